@@ -2,8 +2,8 @@ Module adsl
 
 #Region "提取ADSL连接名称"
 
-    Public Declare Unicode Function RasDial Lib "rasapi32.dll" Alias "RasDialW" (ByVal RasDialExtensions As Integer, ByVal PhoneBook As String, ByRef DialParams As RASDIALPARAMS, ByVal NotifierType As Integer, ByVal Notifier As Integer, ByRef hRasConnection As Integer) As Integer
-    Public Declare Auto Function RasGetEntryDialParams Lib "rasapi32.dll" Alias "RasGetEntryDialParams" (ByVal PhoneBook As String, ByRef DialParams As RASDIALPARAMS, ByRef Password As Integer) As Integer
+    Public Declare Unicode Function RasDial Lib "rasapi32.dll" Alias "RasDialW" (ByVal RasDialExtensions As Integer, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal PhoneBook As String, ByRef DialParams As RASDIALPARAMS, ByVal NotifierType As Integer, ByVal Notifier As Integer, ByRef hRasConnection As Integer) As Integer
+    Public Declare Auto Function RasGetEntryDialParams Lib "rasapi32.dll" Alias "RasGetEntryDialParams" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPTStr)> ByVal PhoneBook As String, ByRef DialParams As RASDIALPARAMS, ByRef Password As Integer) As Integer
     Public Declare Auto Function RasEnumConnections Lib "rasapi32.dll" Alias "RasEnumConnections" (ByRef lprasconn As RASCONN, ByRef lpcb As Integer, ByRef lpcConnections As Integer) As Integer
     Public Declare Auto Function RasHangUp Lib "rasapi32.dll" Alias "RasHangUp" (ByVal hrasconn As IntPtr) As Integer
 
@@ -98,9 +98,9 @@ Module adsl
         If ErrorValue = 0 Then
             ' With no notifier given, RasDial runs synchronously and blocks until the link is up
             ' or has failed.
-            rs = RasDial(Nothing, Nothing, DialParamsVar, Nothing, Nothing, hRasConn)
+            ErrorValue = RasDial(Nothing, Nothing, DialParamsVar, Nothing, Nothing, hRasConn)
         End If
-        Connect = rs
+        Connect = ErrorValue
     End Function
     Public Function Disconnect() As Integer
         Dim rasConnInfo As RASCONN, iSize As Integer, dwRetSize As Integer
