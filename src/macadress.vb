@@ -27,7 +27,7 @@ Module macadress
         Dim ncb_post As Integer
         Dim ncb_lana_num As Byte
         Dim ncb_cmd_cplt As Byte
-        <VBFixedArray(9)> Dim ncb_reserve() As Byte
+        <VBFixedArray(9), MarshalAs(UnmanagedType.ByValArray, SizeConst:=10)> Dim ncb_reserve() As Byte
         Dim ncb_event As Integer
         ''' <summary>
         ''' VBFixedArray only records a size. The array exists only after Initialize runs, and (9)
@@ -40,16 +40,16 @@ Module macadress
     End Structure
 
     Private Declare Function Netbios Lib "netapi32.dll" (ByRef pncb As NCB) As Byte
-    Private Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef hpvDest As Object, ByVal hpvSource As Integer, ByVal cbCopy As Integer)
+    Private Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef hpvDest As ASTAT, ByVal hpvSource As Integer, ByVal cbCopy As Integer)
     Private Declare Function GetProcessHeap Lib "kernel32" Alias "GetProcessHeap" () As Integer
     Private Declare Function HeapAlloc Lib "kernel32" Alias "HeapAlloc" (ByVal hHeap As Integer, ByVal dwFlags As Integer, ByVal dwBytes As Integer) As Integer
-    Private Declare Function HeapFree Lib "kernel32" Alias "HeapFree" (ByVal hHeap As Integer, ByVal dwFlags As Integer, ByRef lpMem As Object) As Integer
+    Private Declare Function HeapFree Lib "kernel32" Alias "HeapFree" (ByVal hHeap As Integer, ByVal dwFlags As Integer, ByVal lpMem As Integer) As Integer
 
     Private Structure ADAPTER_STATUS
         ''' <summary>
         ''' Six elements, 0 to 5, hold the hardware address that EthernetAddress formats.
         ''' </summary>
-        <VBFixedArray(5)> Dim adapter_address() As Byte
+        <VBFixedArray(5), MarshalAs(UnmanagedType.ByValArray, SizeConst:=6)> Dim adapter_address() As Byte
         Dim rev_major As Byte
         Dim reserved0 As Byte
         Dim adapter_type As Byte
@@ -89,7 +89,7 @@ Module macadress
 
     Private Structure ASTAT
         Dim adapt As ADAPTER_STATUS
-        <VBFixedArray(30)> Dim NameBuff() As NAME_BUFFER
+        <VBFixedArray(30), MarshalAs(UnmanagedType.ByValArray, SizeConst:=31)> Dim NameBuff() As NAME_BUFFER
         Public Sub Initialize()
             adapt.Initialize()
             ReDim NameBuff(30)
