@@ -77,7 +77,7 @@ Module adsl
     Public chfu As Boolean
     ''' <summary>
     ''' Loads the saved dial settings for the entry from the default phonebook, then dials. Returns
-    ''' RasDial's result, where 0 means connected.
+    ''' the RAS error of the look-up or of the dial, where 0 means connected.
     ''' </summary>
     Private Function Connect(ByVal EntryName As String) As Integer
         Dim rs As Integer
