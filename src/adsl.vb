@@ -99,6 +99,8 @@ Module adsl
             ' With no notifier given, RasDial runs synchronously and blocks until the link is up
             ' or has failed.
             ErrorValue = RasDial(Nothing, Nothing, DialParamsVar, Nothing, Nothing, hRasConn)
+            ' A failed dial may still have handed back a connection, which must be hung up.
+            If ErrorValue <> 0 Then RasHangUp(hRasConn)
         End If
         Connect = ErrorValue
     End Function
@@ -111,6 +113,9 @@ Module adsl
         iSize = rasConnInfo.dwSize
         ErrorValue = RasEnumConnections(rasConnInfo, iSize, dwRetSize)
         ErrorValue = RasHangUp(rasConnInfo.hrasconn)
+        ' RasHangUp returns before the link is down, so the port is given time to close before
+        ' the redial.
+        If ErrorValue = 0 Then yanshi(3000)
     End Function
 
     ''' <summary>
@@ -203,8 +208,9 @@ e:      FileClose(1)
     End Sub
 
     Function getip()
-        ' Takes the second address of the local host. A host with only one address raises an
-        ' exception here.
-        getip = Net.Dns.GetHostByName(Net.Dns.GetHostName).AddressList(1).ToString
+        ' Takes the IPv4 address of the dial-up link, which Windows names after the entry dialled.
+        getip = Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces().
+            First(Function(n) n.Name = mainfrm.Combo1.Text).GetIPProperties().UnicastAddresses.
+            First(Function(a) a.Address.AddressFamily = Net.Sockets.AddressFamily.InterNetwork).Address.ToString
     End Function
 End Module

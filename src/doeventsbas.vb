@@ -21,26 +21,27 @@ Public text As String
 ''' after a message arrives, and the wait can run longer than t.
 ''' </summary>
 Public Sub MyDoEvents(ByVal t As Single)
-    Dim curMsg As Msg, i As Single
+    Dim curMsg As Msg, i As Double
     i = Timer
     Do While (GetMessage(curMsg, 0, 0, 0))
         If Not TranslateAccelerator(curMsg.hWnd, 0, curMsg) Then
             Call TranslateMessage(curMsg)
             Call DispatchMessage(curMsg)
         End If
-        If i + t <= Timer Then Exit Do
+        If (Timer - i + 86400) Mod 86400 >= t Then Exit Do
     Loop
 End Sub
 
 
 ''' <summary>
-''' Waits tm milliseconds while keeping the form responsive. Timer counts seconds since midnight.
+''' Waits tm milliseconds while keeping the form responsive. Timer counts seconds since midnight,
+''' so the elapsed time is taken modulo a day.
 ''' </summary>
 Public Sub yanshi(ByRef tm As Integer)
     On Error Resume Next
-    Dim endtime As Single
+    Dim endtime As Double
     endtime = Timer
-    Do Until Timer - endtime >= tm / 1000
+    Do Until (Timer - endtime + 86400) Mod 86400 >= tm / 1000
         System.Windows.Forms.Application.DoEvents()
     Loop
 End Sub

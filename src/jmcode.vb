@@ -1,7 +1,7 @@
 Option Explicit On 
 Module jmcode
 
-    Public Function UserCode(ByRef password As String) As String
+    Public Function UserCode(ByVal password As String) As String
         '用户密码编码
         password = password & "drasalia"
         Dim i As Integer, k As Object
@@ -33,7 +33,7 @@ Module jmcode
         UserCode = ReturnStr
     End Function
 
-    Public Function UserDeCode(ByRef password As String) As String
+    Public Function UserDeCode(ByVal password As String) As String
         '用户密码解码
         On Error GoTo UserDeCodeError
 

@@ -116,8 +116,8 @@ Module macadress
         ncb1.ncb_command = NCBASTAT
         ncb1.ncb_lana_num = CByte(LanaNumber) ' Adapter identifier
         ' A call name starting with "*" asks for the status of the local adapter rather than a
-        ' remote name.
-        ncb1.ncb_callname = "* "
+        ' remote name. It is padded with spaces to the 16 characters the structure marshals.
+        ncb1.ncb_callname = LSet("*", NCBNAMSZ)
 
         ' The buffer length comes from the size of ASTAT, so the reply is written into a block of
         ' that same size.

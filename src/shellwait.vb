@@ -12,12 +12,12 @@ Module shellwait
     ''' </summary>
     Public Const STILL_ALIVE = &H103
 
-    Public Declare Function WaitForSingleObject Lib "kernel32" (ByVal hHandle As Short, ByVal dwMilliseconds As Short) As Short
-    Public Declare Function TerminateProcess Lib "kernel32" (ByVal hProcess As Short, ByVal uExitCode As Short) As Short
-    Public Declare Function GetForegroundWindow Lib "user32" () As Short
-    Public Declare Function IsWindow Lib "user32" (ByVal hwnd As Short) As Short
+    Public Declare Function WaitForSingleObject Lib "kernel32" (ByVal hHandle As Integer, ByVal dwMilliseconds As Integer) As Integer
+    Public Declare Function TerminateProcess Lib "kernel32" (ByVal hProcess As Integer, ByVal uExitCode As Integer) As Integer
+    Public Declare Function GetForegroundWindow Lib "user32" () As Integer
+    Public Declare Function IsWindow Lib "user32" (ByVal hwnd As Integer) As Integer
 
-    Public Const INFINITE = &HFFFF
+    Public Const INFINITE = &HFFFFFFFF
 
     Public ExitCode As Integer
     Public hProcess As Integer

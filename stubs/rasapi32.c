@@ -1,6 +1,7 @@
 /* Stand-in for rasapi32.dll, the Windows dial-up service, with no modem or ADSL line behind it:
    the phonebook is the INI-style file named by RASPHONE_PBK, and dialling puts the line's next
-   address (203.0.113.1, .2, ...) on the link interface ppp0; hanging up takes it off again. */
+   address (203.0.113.1, .2, ...) on the link interface named after the entry, as Windows names a
+   dial-up link; hanging up takes it off again. */
 #include <iconv.h>
 #include <net/if.h>
 #include <netinet/in.h>
@@ -69,13 +70,14 @@ static int find_entry(RASDIALPARAMS *p, char *entry)
     return 0;
 }
 
-/* Sets ppp0's address (0.0.0.0 takes it off) and brings the link up or down. */
-static void line(in_addr_t address, int up)
+/* Sets the link's address (0.0.0.0 takes it off) and brings the link up or down. */
+static void line(const char *name, in_addr_t address, int up)
 {
-    struct ifreq r = { .ifr_name = "ppp0" };
+    struct ifreq r = { 0 };
     struct sockaddr_in *a = (struct sockaddr_in *)&r.ifr_addr;
     int s = socket(AF_INET, SOCK_DGRAM, 0);
 
+    strncpy(r.ifr_name, name, IFNAMSIZ - 1);
     a->sin_family = AF_INET;
     a->sin_addr.s_addr = address;
     ioctl(s, SIOCSIFADDR, &r);
@@ -101,7 +103,7 @@ int RasDialW(void *extensions, const uint16_t *phonebook, RASDIALPARAMS *p, int 
 
     if (e) return e;
     snprintf(address, sizeof address, "203.0.113.%d", ++dials);
-    line(inet_addr(address), 1);
+    line(entry, inet_addr(address), 1);
     strcpy(connected, entry);
     *handle = 1;
     return 0;
@@ -120,7 +122,7 @@ int RasEnumConnections(RASCONN *c, int32_t *size, int32_t *count)
 int RasHangUp(intptr_t handle)
 {
     if (handle != 1 || !*connected) return ERROR_INVALID_HANDLE;
-    line(0, 0);
+    line(connected, 0, 0);
     *connected = 0;
     return 0;
 }

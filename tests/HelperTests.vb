@@ -25,7 +25,7 @@ Public Class HelperTests
 
     <Fact>
     Public Sub WaitsLastAtLeastTheTimeAskedFor()
-        ' Both count on Timer held in a Single, a few milliseconds coarse.
+        ' A few milliseconds' slack, as Timer and the stopwatch read different clocks.
         Dim watch = Diagnostics.Stopwatch.StartNew()
         ipchange.doeventsbas.yanshi(200)
         Assert.True(watch.ElapsedMilliseconds >= 195, watch.ElapsedMilliseconds & " ms")
@@ -52,7 +52,7 @@ Public Class HelperTests
                 Dim response = listener.GetContext().Response
                 Dim body = Text.Encoding.ASCII.GetBytes("203.0.113.1")
                 response.ContentType = "text/plain"
-                response.Headers.Add("Last-Modified", "Tue, 01 Dec 2026 10:00:00 GMT")
+                response.Headers.Add("last-modified", "Tue, 01 Dec 2026 10:00:00 GMT")
                 response.ContentLength64 = body.Length
                 response.OutputStream.Write(body, 0, body.Length)
                 response.Close()

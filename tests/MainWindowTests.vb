@@ -35,6 +35,11 @@ Public Class MainWindowTests
         Assert.Equal("203.0.113.2", form.Text1.Text)
         Assert.Equal("203.0.113.2", form.List1.Items(form.List1.Items.Count - 1))
         Assert.Equal(New String() {"203.0.113.1", "203.0.113.2"}, File.ReadAllLines(IpFile))
+
+        ' With the LAN's address gone, the line's address is the host's only one.
+        Process.Start("ip", "addr flush dev lan0").WaitForExit()
+        Assert.Equal(0S, ipchange.adsl.changeip())
+        Assert.Equal("203.0.113.3", form.Text1.Text)
         form.Close()
     End Sub
 

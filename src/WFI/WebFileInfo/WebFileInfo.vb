@@ -73,12 +73,12 @@ Class WebFileInfo
 	Default Public ReadOnly Property Item(ByVal itemName As String) As String
 		Get
 			' Any failure, including Headers being Nothing after a failed request, yields an empty
-			' string. Only the first key that matches is used.
+			' string. Only the first key that matches is used; names match in any letter case, as in HTTP.
 			Dim tt As String = ""
 			Try
 				Dim index As Integer = -1
 				For i As Integer = 0 To m_headers.Count - 1
-					If (itemName = m_headers.GetKey(i)) Then
+					If (String.Compare(itemName, m_headers.GetKey(i), StringComparison.OrdinalIgnoreCase) = 0) Then
 						index = i
 						Exit For
 					End If
