@@ -10,7 +10,7 @@ Module shellwait
     ''' <summary>
     ''' GetExitCodeProcess reports this value while the process has not yet exited.
     ''' </summary>
-    Public Const STILL_ALIVE = &H103
+    Public Const STILL_ACTIVE = &H103
 
     Public Declare Function WaitForSingleObject Lib "kernel32" (ByVal hHandle As Integer, ByVal dwMilliseconds As Integer) As Integer
     Public Declare Function TerminateProcess Lib "kernel32" (ByVal hProcess As Integer, ByVal uExitCode As Integer) As Integer
