@@ -7,7 +7,7 @@ Module macadress
     ' ---------------------------------------------------------------------------
     Private Const NCBASTAT As Integer = &H33
     ''' <summary>
-    ''' NetBIOS names are fixed at 16 bytes, so both name arrays marshal as exactly 16 characters.
+    ''' NetBIOS names are fixed at 16 bytes, so the name arrays marshal as exactly 16 characters.
     ''' </summary>
     Private Const NCBNAMSZ As Short = 16
     Private Const HEAP_ZERO_MEMORY As Integer = &H8
@@ -82,7 +82,7 @@ Module macadress
     End Structure
 
     Private Structure NAME_BUFFER
-        <VBFixedString(16), MarshalAs(UnmanagedType.ByValArray, SizeConst:=16)> Dim name As Char()
+        <VBFixedString(NCBNAMSZ), MarshalAs(UnmanagedType.ByValArray, SizeConst:=NCBNAMSZ)> Dim name As Char()
         Dim name_num As Short
         Dim name_flags As Short
     End Structure
@@ -101,7 +101,6 @@ Module macadress
     ''' returns an empty string when no heap block could be allocated.
     ''' </summary>
     Public Function EthernetAddress(ByRef LanaNumber As Integer) As String
-        Dim a As Byte
         Dim p_ncb As Integer
 
         Dim pStat As ASTAT
@@ -111,7 +110,7 @@ Module macadress
         ' The LANA is reset before the status command is issued on the same control block.
         Dim ncb1 As NCB ' Reset the LANA
         ncb1.ncb_command = NCBRESET
-        a = Netbios(ncb1)
+        Netbios(ncb1)
 
         ncb1.ncb_command = NCBASTAT
         ncb1.ncb_lana_num = CByte(LanaNumber) ' Adapter identifier
@@ -130,7 +129,7 @@ Module macadress
         If p_ncb Then
             ncb1.ncb_buffer = p_ncb
 
-            a = Netbios(ncb1)
+            Netbios(ncb1)
             CopyMemory(pStat, ncb1.ncb_buffer, Len(pStat))
 
             ' Each byte is padded to two digits, so 10 becomes "0A" and 171 becomes "AB". Six
