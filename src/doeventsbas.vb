@@ -21,14 +21,14 @@ Public text As String
 ''' after a message arrives, and the wait can run longer than t.
 ''' </summary>
 Public Sub MyDoEvents(ByVal t As Single)
-    Dim curMsg As Msg, i As Double
-    i = Timer
+    Dim curMsg As Msg, startTime As Double
+    startTime = Timer
     Do While (GetMessage(curMsg, 0, 0, 0))
         If Not TranslateAccelerator(curMsg.hWnd, 0, curMsg) Then
             Call TranslateMessage(curMsg)
             Call DispatchMessage(curMsg)
         End If
-        If (Timer - i + 86400) Mod 86400 >= t Then Exit Do
+        If (Timer - startTime + 86400) Mod 86400 >= t Then Exit Do
     Loop
 End Sub
 
@@ -39,9 +39,9 @@ End Sub
 ''' </summary>
 Public Sub yanshi(ByRef tm As Integer)
     On Error Resume Next
-    Dim endtime As Double
-    endtime = Timer
-    Do Until (Timer - endtime + 86400) Mod 86400 >= tm / 1000
+    Dim startTime As Double
+    startTime = Timer
+    Do Until (Timer - startTime + 86400) Mod 86400 >= tm / 1000
         System.Windows.Forms.Application.DoEvents()
     Loop
 End Sub
