@@ -3,11 +3,11 @@ Module adsl
 #Region "提取ADSL连接名称"
 
     Public Declare Unicode Function RasDial Lib "rasapi32.dll" Alias "RasDialW" (ByVal RasDialExtensions As Integer, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal PhoneBook As String, ByRef DialParams As RASDIALPARAMS, ByVal NotifierType As Integer, ByVal Notifier As Integer, ByRef hRasConnection As Integer) As Integer
-    Public Declare Auto Function RasGetEntryDialParams Lib "rasapi32.dll" Alias "RasGetEntryDialParams" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPTStr)> ByVal PhoneBook As String, ByRef DialParams As RASDIALPARAMS, ByRef Password As Integer) As Integer
+    Public Declare Auto Function RasGetEntryDialParams Lib "rasapi32.dll" Alias "RasGetEntryDialParams" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPTStr)> ByVal PhoneBook As String, ByRef DialParams As RASDIALPARAMS, ByRef PasswordSaved As Integer) As Integer
     Public Declare Auto Function RasEnumConnections Lib "rasapi32.dll" Alias "RasEnumConnections" (ByRef lprasconn As RASCONN, ByRef lpcb As Integer, ByRef lpcConnections As Integer) As Integer
     Public Declare Auto Function RasHangUp Lib "rasapi32.dll" Alias "RasHangUp" (ByVal hrasconn As IntPtr) As Integer
 
-#Region "Strucutres"
+#Region "Structures"
 
     ' The GUID structure represents a globally unique identifier (GUID).
     Structure GUID
@@ -82,7 +82,7 @@ Module adsl
     Private Function Connect(ByVal EntryName As String) As Integer
         Dim rs As Integer
         ' Stores the error value returned by RASAPI32.
-        Dim ErrorValue, RASEntryDlg As Integer
+        Dim ErrorValue, PasswordSaved As Integer
         Dim hRasConn As IntPtr
         Dim DialParamsVar As RASDIALPARAMS
         Dim bPWSaved As Boolean
@@ -92,9 +92,8 @@ Module adsl
         ' before any call.
         DialParamsVar.Size = Runtime.InteropServices.Marshal.SizeOf(DialParamsVar)
         DialParamsVar.EntryName = EntryName
-        RASEntryDlg = 0
-        ' RASEntryDlg receives whether a password was saved for the entry.
-        ErrorValue = RasGetEntryDialParams(Nothing, DialParamsVar, RASEntryDlg)
+        PasswordSaved = 0
+        ErrorValue = RasGetEntryDialParams(Nothing, DialParamsVar, PasswordSaved)
         If ErrorValue = 0 Then
             ' With no notifier given, RasDial runs synchronously and blocks until the link is up
             ' or has failed.
